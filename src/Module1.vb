@@ -137,8 +137,8 @@ Module Module1
                                     BaseTypeForm.Text = basemap.Name
                                     BaseTypeForm.ShowDialog()
                                 Catch
-                                    BaseTypeForm.Text = basemap.Name
                                     BaseTypeForm = New frmBaseType
+                                    BaseTypeForm.Text = basemap.Name
                                     BaseTypeForm.ShowDialog()
                                 End Try
                                 'Create legend item for basemap

@@ -1,0 +1,11 @@
+srfShapeMapFrame|Map|Left=1|Top=8|Width=6|Height=5|Selected=True
+  srfShapeBaseMap|Roads.shp|Line.ForeColor=255|Line.Style=Dash|Line.Width=0.03|Fill.ForeColor=65280|Fill.BackColor=16777215|Fill.Pattern=Cross|Fill.Transparent=True|Symbol.Color=16711680|Symbol.Set=Default|Symbol.Index=12|Symbol.Size=0.15
+  srfShapePostmap|Wells.dat|Symbol.Color=128|Symbol.Set=Default|Symbol.Index=6|Symbol.Size=0.12
+  srfShapeContourMap|Elevation.grd
+  srfShapeImageMap|Rainfall.grd
+  srfShapeWireframe|Mesh.grd
+  srfShapeSurface|Terrain.grd
+  srfShapeReliefMap|Hillshade.grd
+  srfShapeVector|Gradient.grd
+srfShapeMapFrame|Inset|Left=7|Top=3|Width=2|Height=2
+  srfShapeContourMap|Inset.grd
