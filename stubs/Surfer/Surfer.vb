@@ -116,17 +116,19 @@ Public Class Shape
         Me.Type = type
         Me.Name = name
         Select Case type
-            Case SrfShapeType.srfShapeBaseMap, SrfShapeType.srfShapeRectangle
+            Case SrfShapeType.srfShapeBaseMap
+                Line = New LineFormat
+                Fill = New FillFormat
+                Symbol = New MarkerFormat
+            Case SrfShapeType.srfShapeRectangle
                 Line = New LineFormat
                 Fill = New FillFormat
             Case SrfShapeType.srfShapePolyline
                 Line = New LineFormat
+            Case SrfShapeType.srfShapePostmap, SrfShapeType.srfShapeSymbol
+                Symbol = New MarkerFormat
             Case SrfShapeType.srfShapeText
                 Font = New FontFormat
-        End Select
-        Select Case type
-            Case SrfShapeType.srfShapeBaseMap, SrfShapeType.srfShapePostmap, SrfShapeType.srfShapeSymbol
-                Symbol = New MarkerFormat
         End Select
     End Sub
 

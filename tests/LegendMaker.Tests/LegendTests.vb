@@ -117,16 +117,17 @@ Public Class LegendTests
     Public Sub BaseMapGetsTheSampleChosenInTheDialog()
         For choice = 1 To 4
             ' A form raises Shown only the first time it is shown, so each choice gets a new one.
-            Dim dialog As New frmBaseType, options = {dialog.optLine, dialog.optRectangle, dialog.optSymbol, dialog.optImage}
+            Dim dialog As New frmBaseType
+            Dim chosen = {dialog.optLine, dialog.optRectangle, dialog.optSymbol, dialog.optImage}(choice - 1)
             AddHandler dialog.Shown,
                 Sub()
                     message = dialog.Text
-                    options(choice - 1).Checked = True
+                    chosen.Checked = True
                     dialog.cmdOK.PerformClick()
                 End Sub
             BaseTypeForm = dialog
             Dim page = Draw(BaseMap)
-            Dim roads = page(0).Overlays(0), sample = page(2)
+            Dim sample = page(2)
             Assert.Equal("Roads", message)
             Assert.Equal("Roads", page(3).Name)
             Select Case choice
