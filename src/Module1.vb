@@ -69,7 +69,8 @@ Module Module1
         Dim oldRedraw As Boolean = True
         Try
             win = srf.ActiveWindow
-            ' Redraw is turned off while many shapes are added. It is turned back on at the end.
+            ' Redraw is turned off while many shapes are added. It is turned back on at the end,
+            ' or when a setting is not valid.
             ' If there is no active window, the error is ignored.
             win.AutoRedraw = False
         Catch
@@ -103,6 +104,10 @@ Module Module1
             currentTextLeft = legendLeft + textDistance
         Catch
             MsgBox("Error setting legend properties, please check that entries are valid")
+            Try
+                win.AutoRedraw = True
+            Catch
+            End Try
             Exit Sub
         End Try
 

@@ -111,6 +111,7 @@ Public Class LegendTests
         Dim page = Draw(PostAndContour)
         Assert.StartsWith("Error setting legend properties", message)
         Assert.Equal(2, page.Count)
+        Assert.True(win.AutoRedraw)
     End Sub
 
     <Fact>
