@@ -66,7 +66,6 @@ Module Module1
     ''' and moves downward item by item.
     ''' </summary>
     Public Sub CreateLegend()
-        Dim oldRedraw As Boolean = True
         Try
             win = srf.ActiveWindow
             ' Redraw is turned off while many shapes are added. It is turned back on at the end,
