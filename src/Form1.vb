@@ -14,9 +14,9 @@ Public Class Form1
             MsgBox("Surfer could not be reached, or it has no plot open.")
             Exit Sub
         End If
-        x = 0
+        failedItems = 0
         CreateLegend()
-        If x > 0 Then MsgBox(x & " legend item(s) could not be created.")
+        If failedItems > 0 Then MsgBox(failedItems & " legend item(s) could not be created.")
     End Sub
 
     Private Sub cmdSettings_Click(sender As Object, e As EventArgs) Handles cmdSettings.Click

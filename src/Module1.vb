@@ -38,7 +38,7 @@ Module Module1
     ''' <summary>
     ''' Counts failed legend items; it is never reset here.
     ''' </summary>
-    Friend x As Int32 = 0
+    Friend failedItems As Int32 = 0
     ''' <summary>
     ''' Both paths are relative to the folder of the running assembly. The image files are looked up
     ''' under its images subfolder.
@@ -224,10 +224,10 @@ Module Module1
                                 ' itemHeight 0.5 and itemSpacing 0.2, the next item starts at 9.1.
                                 currentTop = currentTop - (itemHeight + itemSpacing)
                             Catch
-                                ' x counts basemap and post map layers whose legend item failed.
+                                ' failedItems counts basemap and post map layers whose legend item failed.
                                 ' After a failure, currentTop does not move, so the next item
                                 ' takes that space.
-                                x = x + 1
+                                failedItems = failedItems + 1
                             End Try
                         Case SrfShapeType.srfShapePostmap
                             'Create symbol for postmap
@@ -255,7 +255,7 @@ Module Module1
                                 End With
                                 currentTop = currentTop - (itemHeight + itemSpacing)
                             Catch
-                                x = x + 1
+                                failedItems = failedItems + 1
                             End Try
                         Case SrfShapeType.srfShapeContourMap
                             'Add legend item for contour map
