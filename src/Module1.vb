@@ -19,8 +19,8 @@ Module Module1
     Friend classedpost As IClassedPostMap
     Friend contourmap As IContourMap
     Friend surfacemap As ISurface
-    Friend shape1 As IShape
-    Friend shape2 As IShape
+    Friend selectedShape As IShape
+    Friend overlay As IShape
     ''' <summary>
     ''' Value 4 is also used, for an imported image of the base map.
     ''' </summary>
@@ -112,9 +112,9 @@ Module Module1
 
         ' doc must already be set; this method does not assign it. Only map frames in the current
         ' selection are handled.
-        For Each shape1 In doc.Selection
-            If shape1.Type = SrfShapeType.srfShapeMapFrame Then
-                mapframe = shape1
+        For Each selectedShape In doc.Selection
+            If selectedShape.Type = SrfShapeType.srfShapeMapFrame Then
+                mapframe = selectedShape
                 'Create label for mapframe
                 Try
                     ' The frame title uses the same left edge as the samples and is drawn bold.
@@ -128,13 +128,13 @@ Module Module1
                 Catch
                 End Try
                 'Iterate through overlays
-                For Each shape2 In mapframe.Overlays
+                For Each overlay In mapframe.Overlays
                     ' Overlay types not listed here get no legend item and take no space.
-                    Select Case shape2.Type
+                    Select Case overlay.Type
                         Case SrfShapeType.srfShapeBaseMap
                             'Do basemap dialog
                             Try
-                                basemap = shape2
+                                basemap = overlay
                                 ' If the dialog cannot be shown, a new frmBaseType is created and
                                 ' shown in its place.
                                 Try
@@ -232,7 +232,7 @@ Module Module1
                         Case SrfShapeType.srfShapePostmap
                             'Create symbol for postmap
                             Try
-                                postmap = shape2
+                                postmap = overlay
                                 symbol = doc.Shapes.AddSymbol(currentLeft, currentTop)
                                 With symbol
                                     .Marker.Color = postmap.Symbol.Color
@@ -259,7 +259,7 @@ Module Module1
                             End Try
                         Case SrfShapeType.srfShapeContourMap
                             'Add legend item for contour map
-                            contourmap = shape2
+                            contourmap = overlay
                             ' This case has no Try, so an error here leaves CreateLegend. The same
                             ' holds for the other image-based cases below.
                             img = doc.Import(LMPath & "\images\srf_contour.gif", "")
@@ -280,7 +280,7 @@ Module Module1
                             currentTop = currentTop - (itemHeight + itemSpacing)
                         Case SrfShapeType.srfShapeImageMap
                             'Add legend item for image map
-                            imagemap = shape2
+                            imagemap = overlay
                             img = doc.Import(LMPath & "\images\srf_image.gif", "")
                             With img
                                 .Left = currentLeft
@@ -299,7 +299,7 @@ Module Module1
                             currentTop = currentTop - (itemHeight + itemSpacing)
                         Case SrfShapeType.srfShapeWireframe
                             'Add legend item for wireframe
-                            wiremap = shape2
+                            wiremap = overlay
                             img = doc.Import(LMPath & "\images\srf_wireframe.gif", "")
                             With img
                                 .Left = currentLeft
@@ -318,7 +318,7 @@ Module Module1
                             currentTop = currentTop - (itemHeight + itemSpacing)
                         Case SrfShapeType.srfShapeSurface
                             'Add legend item for surface
-                            surfacemap = shape2
+                            surfacemap = overlay
                             img = doc.Import(LMPath & "\images\srf_surface.gif", "")
                             With img
                                 .Left = currentLeft
@@ -337,7 +337,7 @@ Module Module1
                             currentTop = currentTop - (itemHeight + itemSpacing)
                         Case SrfShapeType.srfShapeReliefMap
                             'Add legend item for shaded relief map
-                            shadedmap = shape2
+                            shadedmap = overlay
                             img = doc.Import(LMPath & "\images\srf_shaded.gif", "")
                             With img
                                 .Left = currentLeft
@@ -356,7 +356,7 @@ Module Module1
                             currentTop = currentTop - (itemHeight + itemSpacing)
                         Case SrfShapeType.srfShapeVector
                             'Add legend item for vector map
-                            vectormap = shape2
+                            vectormap = overlay
                             img = doc.Import(LMPath & "\images\srf_vector.gif", "")
                             With img
                                 .Left = currentLeft
@@ -374,9 +374,9 @@ Module Module1
                             End With
                             currentTop = currentTop - (itemHeight + itemSpacing)
                     End Select
-                Next shape2
+                Next overlay
             End If
-        Next shape1
+        Next selectedShape
 
         Try
             win.AutoRedraw = True
